@@ -1,4 +1,4 @@
-<%@ Page Language="VB" AutoEventWireup="false" CodeFile="404.aspx.vb" Inherits="error_404" EnableViewState="false" ViewStateEncryptionMode="Always" %>
+<%@ Page Language="VB" AutoEventWireup="false" CodeBehind="404.aspx.vb" Inherits="error_404" EnableViewState="false" ViewStateEncryptionMode="Always" %>
 
 
 <!DOCTYPE html>
