@@ -8,11 +8,15 @@ Public Class NotFoundPageTests
         Me.Site = Site
     End Sub
 
+    Private Shared Sub AssertNotFoundPanel(ByVal Html As String)
+        Assert.Contains("Page Not Found Error", Html)
+        Assert.DoesNotContain("Permalink Loading", Html)
+    End Sub
+
     <Fact>
     Public Sub MissingPathShowsNotFoundPanelWithStyling()
         Dim Html As String = Site.Page("no-such-page")
-        Assert.Contains("Page Not Found Error", Html)
-        Assert.DoesNotContain("Permalink Loading", Html)
+        AssertNotFoundPanel(Html)
         Dim Head As String = Html.Substring(0, Html.IndexOf("</head>"))
         Assert.Contains(".BaseColor {", Head)
         Assert.Contains(".PageBackground {", Head)
@@ -25,8 +29,9 @@ Public Class NotFoundPageTests
         Assert.Equal(NotFound, Site.Redirect("pid=101"))
         Assert.Equal(NotFound, Site.Redirect("pid=102"))
         ' A non-numeric id is left on the permalink panel with no redirect.
-        Assert.Contains("Permalink Loading", Site.Page("pid=abc"))
-        Assert.Null(Site.Redirect("pid=abc"))
+        Dim Html As String = Site.Page("pid=abc")
+        Assert.Contains("Permalink Loading", Html)
+        Assert.Null(Site.RedirectIn(Html))
     End Sub
 
     <Fact>
@@ -42,9 +47,8 @@ Public Class NotFoundPageTests
         Assert.Equal("/default.aspx?viewfolder=true", Site.Redirect("fid=30"))
         Assert.Equal("/default.aspx?viewfolder=true", Site.Redirect("fid=team30"))
         Dim Html As String = Site.Page("fid=nobody")
-        Assert.Contains("Page Not Found Error", Html)
-        Assert.DoesNotContain("Permalink Loading", Html)
-        Assert.Null(Site.Redirect("fid=nobody"))
+        AssertNotFoundPanel(Html)
+        Assert.Null(Site.RedirectIn(Html))
     End Sub
 
     <Fact>

@@ -55,7 +55,12 @@ Public Class Site
 
     ''' <summary>The URL of the redirect that the page registers, or Nothing when it registers none.</summary>
     Public Function Redirect(ByVal Url As String) As String
-        Dim Found As Match = Regex.Match(Page(Url), "RedirectURL\('([^']*)'\);")
+        Return RedirectIn(Page(Url))
+    End Function
+
+    ''' <summary>The URL of the redirect that a page already fetched registers, or Nothing.</summary>
+    Public Shared Function RedirectIn(ByVal Html As String) As String
+        Dim Found As Match = Regex.Match(Html, "RedirectURL\('([^']*)'\);")
         Return If(Found.Success, Found.Groups(1).Value, Nothing)
     End Function
 
