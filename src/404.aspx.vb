@@ -139,31 +139,31 @@ Partial Public Class error_404
 
             ' The provider is prepended here, so the configured connection string must not contain
             ' its own Provider entry.
-            Dim PasswordConnection As New System.Data.OleDb.OleDbConnection("Provider=SQLNCLI11;" & System.Configuration.ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
-            PasswordConnection.Open()
+            Using PasswordConnection As New System.Data.OleDb.OleDbConnection("Provider=SQLNCLI11;" & System.Configuration.ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
+                PasswordConnection.Open()
 
-            SQL = "Select Passwords.Title, PasswordLists.PasswordListID, PasswordLists.PasswordList "
-            SQL = SQL & "FROM [PasswordLists]  "
-            SQL = SQL & "INNER JOIN [Passwords] On PasswordLists.PasswordListID = Passwords.PasswordListID "
-            ' OLE DB binds "?" placeholders by position, so the parameter name is ignored and the
-            ' order of AddWithValue calls must match.
-            SQL = SQL & "WHERE (Passwords.PasswordID = ?) And (Passwords.Deleted = 0)"
-            Dim myAccessCommand4 As New OleDbCommand(SQL, PasswordConnection)
-            myAccessCommand4.Parameters.AddWithValue("@PasswordID", PID)
-            Dim accessDR4 As OleDbDataReader = myAccessCommand4.ExecuteReader
-            If accessDR4.HasRows Then
-                ' If several rows came back, the values from the last row would win.
-                Do While accessDR4.Read()
-                    Session("PasswordListID") = accessDR4.Item("PasswordListID")
-                    Session("PasswordID") = PID
-                    RedirectURL = "/Default.aspx?viewpassword=true&GridVisible=False"
-                Loop
-            Else
-                RedirectURL = "/Error/permalinknotfound.aspx"
-            End If
-            accessDR4.Dispose()
-            myAccessCommand4.Dispose()
-            PasswordConnection.Dispose()
+                SQL = "Select Passwords.Title, PasswordLists.PasswordListID, PasswordLists.PasswordList "
+                SQL = SQL & "FROM [PasswordLists]  "
+                SQL = SQL & "INNER JOIN [Passwords] On PasswordLists.PasswordListID = Passwords.PasswordListID "
+                ' OLE DB binds "?" placeholders by position, so the parameter name is ignored and the
+                ' order of AddWithValue calls must match.
+                SQL = SQL & "WHERE (Passwords.PasswordID = ?) And (Passwords.Deleted = 0)"
+                Using myAccessCommand4 As New OleDbCommand(SQL, PasswordConnection)
+                    myAccessCommand4.Parameters.AddWithValue("@PasswordID", PID)
+                    Using accessDR4 As OleDbDataReader = myAccessCommand4.ExecuteReader
+                        If accessDR4.HasRows Then
+                            ' If several rows came back, the values from the last row would win.
+                            Do While accessDR4.Read()
+                                Session("PasswordListID") = accessDR4.Item("PasswordListID")
+                                Session("PasswordID") = PID
+                                RedirectURL = "/Default.aspx?viewpassword=true&GridVisible=False"
+                            Loop
+                        Else
+                            RedirectURL = "/Error/permalinknotfound.aspx"
+                        End If
+                    End Using
+                End Using
+            End Using
 
             ' Go Direct to Password, where request logged in URL
             Dim RedirectScript As String = "RedirectURL('" & RedirectURL & "');"
@@ -202,26 +202,26 @@ Partial Public Class error_404
 
         Try
 
-            Dim PasswordConnection As New System.Data.OleDb.OleDbConnection("Provider=SQLNCLI11;" & System.Configuration.ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
-            PasswordConnection.Open()
+            Using PasswordConnection As New System.Data.OleDb.OleDbConnection("Provider=SQLNCLI11;" & System.Configuration.ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
+                PasswordConnection.Open()
 
-            SQL = "SELECT PasswordListID "
-            SQL = SQL & "FROM [PasswordLists] "
-            SQL = SQL & "WHERE (PasswordListID = ?)"
-            Dim myAccessCommand2 As New OleDbCommand(SQL, PasswordConnection)
-            myAccessCommand2.Parameters.AddWithValue("@PasswordListID", PLID)
-            Dim accessDR2 As OleDbDataReader = myAccessCommand2.ExecuteReader
-            If accessDR2.HasRows Then
-                Do While accessDR2.Read()
-                    Session("PasswordListID") = PLID
-                    RedirectURL = "/default.aspx?viewpasswordlist=true"
-                Loop
-            Else
-                RedirectURL = "/error/permalinknotfound.aspx"
-            End If
-            accessDR2.Dispose()
-            myAccessCommand2.Dispose()
-            PasswordConnection.Dispose()
+                SQL = "SELECT PasswordListID "
+                SQL = SQL & "FROM [PasswordLists] "
+                SQL = SQL & "WHERE (PasswordListID = ?)"
+                Using myAccessCommand2 As New OleDbCommand(SQL, PasswordConnection)
+                    myAccessCommand2.Parameters.AddWithValue("@PasswordListID", PLID)
+                    Using accessDR2 As OleDbDataReader = myAccessCommand2.ExecuteReader
+                        If accessDR2.HasRows Then
+                            Do While accessDR2.Read()
+                                Session("PasswordListID") = PLID
+                                RedirectURL = "/default.aspx?viewpasswordlist=true"
+                            Loop
+                        Else
+                            RedirectURL = "/error/permalinknotfound.aspx"
+                        End If
+                    End Using
+                End Using
+            End Using
 
             ' Go Direct to Password List, where request logged in URL
             Dim RedirectScript As String = "RedirectURL('" & RedirectURL & "');"
@@ -256,26 +256,26 @@ Partial Public Class error_404
 
         Try
 
-            Dim PasswordConnection As New System.Data.OleDb.OleDbConnection("Provider=SQLNCLI11;" & System.Configuration.ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
-            PasswordConnection.Open()
+            Using PasswordConnection As New System.Data.OleDb.OleDbConnection("Provider=SQLNCLI11;" & System.Configuration.ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
+                PasswordConnection.Open()
 
-            SQL = "SELECT PasswordListID "
-            SQL = SQL & "FROM [PasswordLists] "
-            SQL = SQL & "WHERE (PasswordListID = ?)"
-            Dim myAccessCommand2 As New OleDbCommand(SQL, PasswordConnection)
-            myAccessCommand2.Parameters.AddWithValue("@PasswordListID", FID)
-            Dim accessDR2 As OleDbDataReader = myAccessCommand2.ExecuteReader
-            If accessDR2.HasRows Then
-                Do While accessDR2.Read()
-                    Session("PasswordListID") = FID
-                    RedirectURL = "/default.aspx?viewfolder=true"
-                Loop
-            Else
-                RedirectURL = "/error/permalinknotfound.aspx"
-            End If
-            accessDR2.Dispose()
-            myAccessCommand2.Dispose()
-            PasswordConnection.Dispose()
+                SQL = "SELECT PasswordListID "
+                SQL = SQL & "FROM [PasswordLists] "
+                SQL = SQL & "WHERE (PasswordListID = ?)"
+                Using myAccessCommand2 As New OleDbCommand(SQL, PasswordConnection)
+                    myAccessCommand2.Parameters.AddWithValue("@PasswordListID", FID)
+                    Using accessDR2 As OleDbDataReader = myAccessCommand2.ExecuteReader
+                        If accessDR2.HasRows Then
+                            Do While accessDR2.Read()
+                                Session("PasswordListID") = FID
+                                RedirectURL = "/default.aspx?viewfolder=true"
+                            Loop
+                        Else
+                            RedirectURL = "/error/permalinknotfound.aspx"
+                        End If
+                    End Using
+                End Using
+            End Using
 
             ' Go Direct to Folder, where request logged in URL
             Dim RedirectScript As String = "RedirectURL('" & RedirectURL & "');"
@@ -306,23 +306,23 @@ Partial Public Class error_404
         Dim SQL As String = ""
         Dim PasswordListID As String = ""
 
-        Dim PasswordConnection As New System.Data.OleDb.OleDbConnection("Provider=SQLNCLI11;" & System.Configuration.ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
-        PasswordConnection.Open()
+        Using PasswordConnection As New System.Data.OleDb.OleDbConnection("Provider=SQLNCLI11;" & System.Configuration.ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
+            PasswordConnection.Open()
 
-        SQL = "SELECT PasswordListID "
-        SQL = SQL & "FROM [PasswordLists] "
-        SQL = SQL & "WHERE (CustomPermalink = ?)"
-        Dim myAccessCommand As New OleDbCommand(SQL, PasswordConnection)
-        myAccessCommand.Parameters.AddWithValue("@CustomPermalink", CustomPermalink)
-        Dim accessDR As OleDbDataReader = myAccessCommand.ExecuteReader
-        If accessDR.HasRows Then
-            Do While accessDR.Read()
-                PasswordListID = accessDR.Item("PasswordListID").ToString()
-            Loop
-        End If
-        accessDR.Dispose()
-        myAccessCommand.Dispose()
-        PasswordConnection.Dispose()
+            SQL = "SELECT PasswordListID "
+            SQL = SQL & "FROM [PasswordLists] "
+            SQL = SQL & "WHERE (CustomPermalink = ?)"
+            Using myAccessCommand As New OleDbCommand(SQL, PasswordConnection)
+                myAccessCommand.Parameters.AddWithValue("@CustomPermalink", CustomPermalink)
+                Using accessDR As OleDbDataReader = myAccessCommand.ExecuteReader
+                    If accessDR.HasRows Then
+                        Do While accessDR.Read()
+                            PasswordListID = accessDR.Item("PasswordListID").ToString()
+                        Loop
+                    End If
+                End Using
+            End Using
+        End Using
 
         Return PasswordListID
 
@@ -341,28 +341,28 @@ Partial Public Class error_404
 
         Try
 
-            Dim PasswordConnection As New System.Data.OleDb.OleDbConnection("Provider=SQLNCLI11;" & System.Configuration.ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
-            PasswordConnection.Open()
+            Using PasswordConnection As New System.Data.OleDb.OleDbConnection("Provider=SQLNCLI11;" & System.Configuration.ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
+                PasswordConnection.Open()
 
-            SQL = "SELECT HostID "
-            SQL = SQL & "FROM [Hosts] "
-            SQL = SQL & "WHERE (HostID = ?) AND (Folder = 1)"
-            Dim myAccessCommand2 As New OleDbCommand(SQL, PasswordConnection)
-            myAccessCommand2.Parameters.AddWithValue("@HostID", hfid)
-            Dim accessDR2 As OleDbDataReader = myAccessCommand2.ExecuteReader
-            If accessDR2.HasRows Then
-                Do While accessDR2.Read()
-                    ' The host and host folder paths both use PermalinkHostID. The view flag in
-                    ' the URL is what tells the target page which of the two was meant.
-                    Session("PermalinkHostID") = hfid
-                    RedirectURL = "/default.aspx?viewhostfolder=true"
-                Loop
-            Else
-                RedirectURL = "/error/permalinknotfound.aspx"
-            End If
-            accessDR2.Dispose()
-            myAccessCommand2.Dispose()
-            PasswordConnection.Dispose()
+                SQL = "SELECT HostID "
+                SQL = SQL & "FROM [Hosts] "
+                SQL = SQL & "WHERE (HostID = ?) AND (Folder = 1)"
+                Using myAccessCommand2 As New OleDbCommand(SQL, PasswordConnection)
+                    myAccessCommand2.Parameters.AddWithValue("@HostID", hfid)
+                    Using accessDR2 As OleDbDataReader = myAccessCommand2.ExecuteReader
+                        If accessDR2.HasRows Then
+                            Do While accessDR2.Read()
+                                ' The host and host folder paths both use PermalinkHostID. The view flag in
+                                ' the URL is what tells the target page which of the two was meant.
+                                Session("PermalinkHostID") = hfid
+                                RedirectURL = "/default.aspx?viewhostfolder=true"
+                            Loop
+                        Else
+                            RedirectURL = "/error/permalinknotfound.aspx"
+                        End If
+                    End Using
+                End Using
+            End Using
 
             ' Go Direct to Host Folder, where request logged in URL
             Dim RedirectScript As String = "RedirectURL('" & RedirectURL & "');"
@@ -396,26 +396,26 @@ Partial Public Class error_404
 
         Try
 
-            Dim PasswordConnection As New System.Data.OleDb.OleDbConnection("Provider=SQLNCLI11;" & System.Configuration.ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
-            PasswordConnection.Open()
+            Using PasswordConnection As New System.Data.OleDb.OleDbConnection("Provider=SQLNCLI11;" & System.Configuration.ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
+                PasswordConnection.Open()
 
-            SQL = "SELECT HostID "
-            SQL = SQL & "FROM [Hosts] "
-            SQL = SQL & "WHERE (HostID = ?) AND (Folder = 0)"
-            Dim myAccessCommand2 As New OleDbCommand(SQL, PasswordConnection)
-            myAccessCommand2.Parameters.AddWithValue("@HostID", hid)
-            Dim accessDR2 As OleDbDataReader = myAccessCommand2.ExecuteReader
-            If accessDR2.HasRows Then
-                Do While accessDR2.Read()
-                    Session("PermalinkHostID") = hid
-                    RedirectURL = "/default.aspx?viewhost=true"
-                Loop
-            Else
-                RedirectURL = "/error/permalinknotfound.aspx"
-            End If
-            accessDR2.Dispose()
-            myAccessCommand2.Dispose()
-            PasswordConnection.Dispose()
+                SQL = "SELECT HostID "
+                SQL = SQL & "FROM [Hosts] "
+                SQL = SQL & "WHERE (HostID = ?) AND (Folder = 0)"
+                Using myAccessCommand2 As New OleDbCommand(SQL, PasswordConnection)
+                    myAccessCommand2.Parameters.AddWithValue("@HostID", hid)
+                    Using accessDR2 As OleDbDataReader = myAccessCommand2.ExecuteReader
+                        If accessDR2.HasRows Then
+                            Do While accessDR2.Read()
+                                Session("PermalinkHostID") = hid
+                                RedirectURL = "/default.aspx?viewhost=true"
+                            Loop
+                        Else
+                            RedirectURL = "/error/permalinknotfound.aspx"
+                        End If
+                    End Using
+                End Using
+            End Using
 
             ' Go Direct to Host, where request logged in URL
             Dim RedirectScript As String = "RedirectURL('" & RedirectURL & "');"
