@@ -22,7 +22,8 @@ Partial Public Class error_404
 
 
             ' The permalink panel is chosen only by which marker is present, before the id is
-            ' checked. Only the fid branch switches back to the not-found panel.
+            ' checked. An id that is not numeric, or an unknown custom fid, switches back to the
+            ' not-found panel.
             If InStr(OriginalRawURL, "/pid=") Then
                 PageNotFoundDiv.Visible = False
                 PermalinkDiv.Visible = True
@@ -54,12 +55,15 @@ Partial Public Class error_404
                 ' everything from the marker to the end of the URL.
                 OriginalRawURL = OriginalRawURL.Substring(NumberPos - 1, OriginalRawURL.Length - NumberPos + 1)
                 ' This skips the 5-character "/pid=" and drops the added slash. Anything after the
-                ' id, such as "?x=1", stays in PID, so IsNumeric fails and no redirect is
-                ' registered.
+                ' id, such as "?x=1", stays in PID, so IsNumeric fails and the not-found panel
+                ' shows instead.
                 PID = OriginalRawURL.Substring(5, OriginalRawURL.Length - 6)
 
                 If IsNumeric(PID) Then
                     RedirectPermalink(PID)
+                Else
+                    PageNotFoundDiv.Visible = True
+                    PermalinkDiv.Visible = False
                 End If
             Else
                 NumberPos = InStr(OriginalRawURL, "/plid=")
@@ -71,6 +75,9 @@ Partial Public Class error_404
 
                     If IsNumeric(PLID) Then
                         RedirectPasswordListPermalink(PLID)
+                    Else
+                        PageNotFoundDiv.Visible = True
+                        PermalinkDiv.Visible = False
                     End If
                 Else
                     NumberPos = InStr(OriginalRawURL, "/fid=")
@@ -105,6 +112,9 @@ Partial Public Class error_404
 
                             If IsNumeric(HFID) Then
                                 RedirectHostFolderPermalink(HFID)
+                            Else
+                                PageNotFoundDiv.Visible = True
+                                PermalinkDiv.Visible = False
                             End If
                         Else
                             NumberPos = InStr(OriginalRawURL, "/hid=")
@@ -114,6 +124,9 @@ Partial Public Class error_404
 
                                 If IsNumeric(HID) Then
                                     RedirectHostPermalink(HID)
+                                Else
+                                    PageNotFoundDiv.Visible = True
+                                    PermalinkDiv.Visible = False
                                 End If
                             End If
                         End If

@@ -28,9 +28,9 @@ Public Class NotFoundPageTests
         Assert.Equal("/Default.aspx?viewpassword=true&GridVisible=False", Site.Redirect("pid=100"))
         Assert.Equal(NotFound, Site.Redirect("pid=101"))
         Assert.Equal(NotFound, Site.Redirect("pid=102"))
-        ' A non-numeric id is left on the permalink panel with no redirect.
+        ' A non-numeric id brings back the not-found panel, with no redirect.
         Dim Html As String = Site.Page("pid=abc")
-        Assert.Contains("Permalink Loading", Html)
+        AssertNotFoundPanel(Html)
         Assert.Null(Site.RedirectIn(Html))
     End Sub
 
