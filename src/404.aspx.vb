@@ -11,7 +11,7 @@ Partial Public Class error_404
 
             ' The trailing slash is the one character the extraction below drops from the end. For
             ' example, "/pid=123" becomes "/pid=123/", and the id comes out as "123".
-            Dim OriginalRawURL As String = Request.RawUrl.ToString & ("/")
+            Dim OriginalRawURL As String = Request.RawUrl & "/"
             Dim FID As String = ""
             Dim PLID As String = ""
             Dim HFID As String = ""
@@ -184,7 +184,7 @@ Partial Public Class error_404
             ' ScriptManager registers a given type and key pair only once per page, so all the
             ' redirect methods share the key "JavaScript" and only the first registration in a
             ' request would run.
-            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "JavaScript", RedirectScript.ToString(), True)
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "JavaScript", RedirectScript, True)
 
         Catch ex As Exception
             If ex.Message = "RedirectException" Then ' Catch error when Response.End is called
@@ -238,7 +238,7 @@ Partial Public Class error_404
 
             ' Go Direct to Password List, where request logged in URL
             Dim RedirectScript As String = "RedirectURL('" & RedirectURL & "');"
-            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "JavaScript", RedirectScript.ToString(), True)
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "JavaScript", RedirectScript, True)
 
         Catch ex As Exception
             If ex.Message = "RedirectException" Then ' Catch error when Response.End is called
@@ -292,7 +292,7 @@ Partial Public Class error_404
 
             ' Go Direct to Folder, where request logged in URL
             Dim RedirectScript As String = "RedirectURL('" & RedirectURL & "');"
-            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "JavaScript", RedirectScript.ToString(), True)
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "JavaScript", RedirectScript, True)
 
         Catch ex As Exception
             If ex.Message = "RedirectException" Then ' Catch error when Response.End is called
@@ -379,7 +379,7 @@ Partial Public Class error_404
 
             ' Go Direct to Host Folder, where request logged in URL
             Dim RedirectScript As String = "RedirectURL('" & RedirectURL & "');"
-            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "JavaScript", RedirectScript.ToString(), True)
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "JavaScript", RedirectScript, True)
 
         Catch ex As Exception
             If ex.Message = "RedirectException" Then ' Catch error when Response.End is called
@@ -432,7 +432,7 @@ Partial Public Class error_404
 
             ' Go Direct to Host, where request logged in URL
             Dim RedirectScript As String = "RedirectURL('" & RedirectURL & "');"
-            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "JavaScript", RedirectScript.ToString(), True)
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "JavaScript", RedirectScript, True)
 
         Catch ex As Exception
             If ex.Message = "RedirectException" Then ' Catch error when Response.End is called
