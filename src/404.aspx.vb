@@ -18,7 +18,6 @@ Partial Public Class error_404
             Dim HID As String = ""
             Dim PID As String = ""
             Dim NumberPos As String = ""
-            Dim Output As String = ""
 
 
             ' The permalink panel is chosen only by which marker is present, before the id is
