@@ -17,7 +17,7 @@ Partial Public Class error_404
             Dim HFID As String = ""
             Dim HID As String = ""
             Dim PID As String = ""
-            Dim NumberPos As String = ""
+            Dim NumberPos As Integer = 0
 
 
             ' The permalink panel is chosen only by which marker is present, before the id is
@@ -44,7 +44,7 @@ Partial Public Class error_404
                 PermalinkDiv.Visible = True
             End If
 
-            ' NumberPos holds InStr's 1-based position as a string, and "0" means not found.
+            ' NumberPos holds InStr's 1-based position, and 0 means not found.
             ' Markers are tried in the order pid, plid, fid, hfid, hid, and the first one found
             ' wins. The leading slash keeps "/plid=" from matching "/pid=" and "/hfid=" from
             ' matching "/fid=".
